@@ -4,7 +4,9 @@ Public Class ScreenSaverForm
         Me.Width = Screen.PrimaryScreen.Bounds.Width
         Me.Height = Screen.PrimaryScreen.Bounds.Height
         Cursor.Hide()
+        ' Load runs before the form is first shown, so it is shown here for the frames to appear.
         ' The whole animation runs here and returns only after the mouse moves.
+        Me.Show()
         Dim sc As New screeneffect_main
         sc.Main()
     End Sub

@@ -44,6 +44,7 @@ Class screeneffect_main
 
         blak.Opacity = 100
 
+        blackdraw.Dispose()
         blackdraw = blak.CreateGraphics
 
         cd_x = 0
@@ -498,6 +499,8 @@ rainy:
         ' second loop shrinks the picture back.
         GoTo c
 z:
+        blackdraw.Dispose()
+        scrbm.Dispose()
         blak.Close()
     End Sub
 
