@@ -5,8 +5,8 @@ Public Class ScreenSaverForm
         Me.Height = Screen.PrimaryScreen.Bounds.Height
         Cursor.Hide()
         ' Load runs before the form is first shown, so it is shown here for the frames to appear.
-        ' The whole animation runs here and returns only after the mouse moves.
         Me.Show()
+        ' The whole animation runs here and returns only after the mouse moves.
         Dim sc As New screeneffect_main
         sc.Main()
     End Sub
