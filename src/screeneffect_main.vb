@@ -13,15 +13,12 @@ Class screeneffect_main
         Dim h_cut As Integer
         Dim w_cut As Integer
 
-        Dim cp1 As Point
         Dim captureheight As Integer ' height of screen
         Dim capturewidth As Integer ' width of screen
         Dim scrbm As Bitmap
 
-        cp1 = New Point(0, 0)
-        capturewidth = Screen.GetBounds(cp1).Width
-        cp1 = New Point(0, 0)
-        captureheight = Screen.GetBounds(cp1).Height
+        capturewidth = Screen.GetBounds(New Point(0, 0)).Width
+        captureheight = Screen.GetBounds(New Point(0, 0)).Height
         scrbm = New Bitmap(capturewidth, captureheight)
 
         ' This Graphics first targets the bitmap for the capture. It is replaced by the form's
