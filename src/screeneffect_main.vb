@@ -30,7 +30,7 @@ Class screeneffect_main
         ' window.
         blackdraw.CopyFromScreen(0, 0, 0, 0, New Size(capturewidth, captureheight))
 
-        blak = screensaverform
+        blak = ScreenSaverForm
 
         Cursor.Hide()
         SetCursorPos(Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
