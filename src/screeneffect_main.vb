@@ -1,7 +1,7 @@
 Class screeneffect_main
     ''' <summary>
     ''' Captures the screen, then chains effects through GoTo labels until the cursor moves more
-    ''' than 10 pixels. Label z is the only exit.
+    ''' than 10 pixels. Label leave is the only exit.
     ''' </summary>
     Public Sub Main()
         Dim rotor As Single
@@ -52,7 +52,7 @@ Class screeneffect_main
         rotor = 1
 
         Randomize()
-        ' Gives 1 to 6. Case 1 has no jump and falls through into label x.
+        ' Gives 1 to 6. Case 1 has no jump and falls through into twistin.
         effectnum = Int(6 * Rnd() + 1)
 
         Select Case effectnum
@@ -60,9 +60,9 @@ Class screeneffect_main
             Case 2
                 GoTo spinin
             Case 3
-                GoTo b
+                GoTo shrink
             Case 4
-                GoTo c
+                GoTo settle
             Case 5
                 GoTo rainy
             Case 6
@@ -70,7 +70,7 @@ Class screeneffect_main
         End Select
 
 ' Each frame shrinks the picture by 3 pixels and adds to the accumulated rotation.
-x:
+twistin:
         Do Until w_cut <= 0
             ' The transform is never reset, so each frame's rotation builds on all earlier ones.
             blackdraw.RotateTransform(rotor, System.Drawing.Drawing2D.MatrixOrder.Prepend)
@@ -85,21 +85,21 @@ x:
             ' The cursor is polled each frame because this runs inside the form's Load handler,
             ' and no mouse events arrive until it returns.
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
 
         Loop
         Randomize()
-        ' Gives 11 to 13. Case 11 falls through into label m.
+        ' Gives 11 to 13. Case 11 falls through into twistout.
         effectnum = Int(3 * Rnd() + 11)
         Select Case effectnum
             Case 11
@@ -109,7 +109,7 @@ x:
                 GoTo grow
         End Select
 
-m:
+twistout:
         Do Until w_cut >= capturewidth
             blackdraw.RotateTransform(rotor)
             blackdraw.DrawImage(scrbm, cd_x, cd_y, w_cut, h_cut)
@@ -121,16 +121,16 @@ m:
             h_cut += 3
 
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
         Loop
 
@@ -141,16 +141,16 @@ m:
             rotor += 0.1F
             w_cut += 1
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
         Loop
         Randomize()
@@ -158,14 +158,14 @@ m:
         effectnum = Int(5 * Rnd() + 1)
         Select Case effectnum
             Case 1
-                GoTo x
+                GoTo twistin
 
             Case 2 'nothing
             Case 3
-                GoTo b
+                GoTo shrink
 
             Case 4
-                GoTo c
+                GoTo settle
 
             Case 5
                 GoTo rainy
@@ -190,16 +190,16 @@ spinin:
                 rotor -= 1
             End If
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
         Loop
 
@@ -208,14 +208,14 @@ spinin:
         effectnum = Int(4 * Rnd() + 11)
         Select Case effectnum
             Case 11
-                GoTo m
+                GoTo twistout
 
             Case 12
             Case 13
                 GoTo grow
 
             Case 14
-                GoTo c
+                GoTo settle
         End Select
 
 spinout:
@@ -237,38 +237,38 @@ spinout:
                 rotor -= 1
             End If
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
 
         Loop
         Randomize()
-        ' Case 3 falls through into label b.
+        ' Case 3 falls through into shrink.
         effectnum = Int(5 * Rnd() + 1)
         Select Case effectnum
             Case 1
-                GoTo x
+                GoTo twistin
 
             Case 2
                 GoTo spinin
 
             Case 3
             Case 4
-                GoTo c
+                GoTo settle
 
             Case 5
                 GoTo rainy
         End Select
 
-b:
+shrink:
         Do Until w_cut <= 20
             blackdraw.DrawImage(scrbm, cd_x, cd_y, w_cut, h_cut)
             cd_x += 3
@@ -279,16 +279,16 @@ b:
             h_cut = Int(h_cut / 1.06)
 
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
 
         Loop
@@ -297,7 +297,7 @@ b:
         effectnum = Int(3 * Rnd() + 11)
         Select Case effectnum
             Case 11
-                GoTo m
+                GoTo twistout
 
             Case 12
                 GoTo spinout
@@ -313,40 +313,40 @@ grow:
             w_cut += 10
             h_cut += 10
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
 
         Loop
         Randomize()
-        ' Gives 1 to 7. Cases 6 and 7 repeat 1 and 2, which doubles the odds of x and spinin. Case
-        ' 4 falls through into c.
+        ' Gives 1 to 7. Cases 6 and 7 repeat 1 and 2, which doubles the odds of twistin and
+        ' spinin. Case 4 falls through into settle.
         effectnum = Int(7 * Rnd() + 1)
         Select Case effectnum
             Case 1
-                GoTo x
+                GoTo twistin
             Case 2
                 GoTo spinin
             Case 3
-                GoTo b
+                GoTo shrink
             Case 4
             Case 5
                 GoTo rainy
             Case 6
-                GoTo x
+                GoTo twistin
             Case 7
                 GoTo spinin
         End Select
 
-c:
+settle:
         Do Until w_cut >= capturewidth
             blackdraw.DrawImage(scrbm, cd_x, cd_y, w_cut, h_cut)
             blackdraw.RotateTransform(rotor)
@@ -383,16 +383,16 @@ c:
             End If
 
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
         Loop
 
@@ -432,16 +432,16 @@ c:
             End If
 
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
         Loop
         Randomize()
@@ -449,13 +449,13 @@ c:
         effectnum = Int(4 * Rnd() + 1)
         Select Case effectnum
             Case 1
-                GoTo x
+                GoTo twistin
             Case 2
                 GoTo spinin
             Case 3
-                GoTo b
+                GoTo shrink
             Case 4
-                GoTo c
+                GoTo settle
         End Select
 
 rainy:
@@ -480,22 +480,22 @@ rainy:
             cd_y -= 2
 
             If (Cursor.Position.X - cp.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.X - Cursor.Position.X > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (Cursor.Position.Y - cp.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
             If (cp.Y - Cursor.Position.Y > 10) Then
-                GoTo z
+                GoTo leave
             End If
         Loop
-        ' The first loop in c is skipped because the width is already past the screen width. Its
-        ' second loop shrinks the picture back.
-        GoTo c
-z:
+        ' The first loop in settle is skipped because the width is already past the screen width.
+        ' Its second loop shrinks the picture back.
+        GoTo settle
+leave:
         blackdraw.Dispose()
         scrbm.Dispose()
         blak.Close()
